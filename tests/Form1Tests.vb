@@ -1,14 +1,105 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-Public Class Form1Tests
+' One test a job of Form1, as the user drives it.
+Public Class JobTests
     <Fact>
     Public Sub StartListsThePortsAndOpensTheLastOne()
         Using s As New Session()
-            Dim ports = s.Form.ComboBox1.Items
-            Assert.Contains(Cable.Port, ports.Cast(Of String)())
+            Dim ports = s.Get(Function() s.Form.ComboBox1.Items.Cast(Of String)().ToList())
+            Assert.Contains(s.Cable.Port, ports)
             Assert.True(s.Form.SerialPort1.IsOpen)
-            Assert.Equal(ports(ports.Count - 1), s.Form.SerialPort1.PortName)
-            Assert.Empty(s.Messages)
+            Assert.Equal(ports.Last(), s.Form.SerialPort1.PortName)
+            Assert.Empty(s.Messages())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NameIsUpperCaseAndAnEditAsksForTheSampleAgain()
+        Using s = Session.OnCable()
+            s.Press("key", "F1")
+            s.Press("type", "e")
+            Assert.Equal("E", s.Get(Function() s.Form.TextBox1.Text))
+            s.Sample()
+            s.Press("key", "F1")
+            s.Press("type", "t")
+            s.Press("key", "F3")
+            Assert.Equal({"お手本表示を先に済ませてください。"}, s.Messages())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SampleKeysTheNameAndShowsItsLetters()
+        Using s = Session.OnCable()
+            s.SetName("ET")
+            s.Sample()
+            Assert.Equal("abab", s.Cable.Received())
+            Assert.Equal("E", s.Get(Function() s.Form.Label6.Text))
+            Assert.Equal("T", s.Get(Function() s.Form.Label7.Text))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PracticeDecodesTheKeyingInBlack()
+        Using s = Session.OnCable()
+            s.SetName("TE")
+            s.Sample()
+            s.Press("key", "F3")
+            s.Key("- .")
+            Assert.Equal("TE", s.Decoded())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StartRunKeyedRightOpensForm2AndPlaysTheFanfare()
+        Using s = Session.OnCable()
+            s.SetName("E")
+            s.Sample()
+            s.Press("key", "F4")
+            s.Key(".")
+            Dim form2 As Form2 = Nothing
+            Assert.True(Session.WaitFor(Function() s.Get(Function() Application.OpenForms.OfType(Of Form2)().FirstOrDefault()) IsNot Nothing, 3000))
+            Assert.Equal("Eさん　よくできました。！", s.Get(Function() Application.OpenForms.OfType(Of Form2)().First().Label1.Text))
+            Assert.True(Session.WaitFor(Function() s.Cable.Received() = "ab" & "cbcbcbcbcbcbcbcbcbcbcb", 5000), s.Cable.Received())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SpeedKeysSetTheSampleUnitAndADashIsThreeUnits()
+        Using s = Session.OnCable()
+            s.SetName("A")
+            For i = 1 To 10
+                s.Press("key", "F6")
+            Next
+            Assert.Equal(100D, s.Get(Function() s.Form.NumericUpDown1.Value))
+            s.Sample()
+            Dim gaps = s.Cable.Gaps()
+            Assert.InRange(gaps(0), 45, 100)
+            Assert.InRange(gaps(2), 160, 260)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PortChoiceOpensTheChosenPortOrSaysWhyNot()
+        Dim unplugged As New Cable("/dev/ttyACM8")
+        Using s As New Session()
+            unplugged.Dispose()
+            s.SetName("E")
+            s.ChoosePort(unplugged.Port)
+            Assert.StartsWith("COMポートを開けませんでした。", s.Messages().Last())
+            s.Press("key", "F2")
+            Assert.Equal("COMポートがまだ選択されていません。", s.Messages().Last())
+            s.ChoosePort(s.Cable.Port)
+            Assert.True(s.Form.SerialPort1.IsOpen)
+            s.Sample()
+            Assert.Equal("ab", s.Cable.Received())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheWindowClosesThePort()
+        Using s = Session.OnCable()
+            s.Do(Sub() s.Form.Close())
+            Assert.False(s.Form.SerialPort1.IsOpen)
         End Using
     End Sub
 End Class

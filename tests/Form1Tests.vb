@@ -29,9 +29,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub SampleKeysTheNameAndShowsItsLetters()
-        Using s = Session.OnCable()
-            s.SetName("ET")
-            s.Sample()
+        Using s = Session.Sampled("ET")
             Assert.Equal("abab", s.Cable.Received())
             Assert.Equal("E", s.Get(Function() s.Form.Label6.Text))
             Assert.Equal("T", s.Get(Function() s.Form.Label7.Text))
@@ -40,9 +38,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub PracticeDecodesTheKeyingInBlack()
-        Using s = Session.OnCable()
-            s.SetName("TE")
-            s.Sample()
+        Using s = Session.Sampled("TE")
             s.Press("key", "F3")
             s.Key("- .")
             Assert.Equal("TE", s.Decoded())
@@ -51,12 +47,9 @@ Public Class JobTests
 
     <Fact>
     Public Sub StartRunKeyedRightOpensForm2AndPlaysTheFanfare()
-        Using s = Session.OnCable()
-            s.SetName("E")
-            s.Sample()
+        Using s = Session.Sampled("E")
             s.Press("key", "F4")
             s.Key(".")
-            Dim form2 As Form2 = Nothing
             Assert.True(Session.WaitFor(Function() s.Get(Function() Application.OpenForms.OfType(Of Form2)().FirstOrDefault()) IsNot Nothing, 3000))
             Assert.Equal("Eさん　よくできました。！", s.Get(Function() Application.OpenForms.OfType(Of Form2)().First().Label1.Text))
             Assert.True(Session.WaitFor(Function() s.Cable.Received() = "ab" & "cbcbcbcbcbcbcbcbcbcbcb", 5000), s.Cable.Received())

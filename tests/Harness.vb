@@ -87,6 +87,14 @@ Public Class Session
         Return s
     End Function
 
+    ' A session on the cable whose name has been set and played as the sample.
+    Public Shared Function Sampled(name As String) As Session
+        Dim s = OnCable()
+        s.SetName(name)
+        s.Sample()
+        Return s
+    End Function
+
     Private Sub CloseMessageBoxes(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If f.GetType().Name = "MessageBoxForm" Then
@@ -135,33 +143,47 @@ Public Class Session
         Assert.True(WaitFor(Function() Cable.Quiet(1200), 20000), "no sample was sent")
     End Sub
 
-    ' Keys letters on the cable as the Arduino does, "." a dot (60 ms) and "-" a dash (180 ms),
+    ' Keys letters on the cable as the Arduino does, "." a dot (60 ms unless said) and "-" a dash (180 ms),
     ' a space between letters, and waits after each letter until the program has read it.
-    Public Sub Key(code As String)
+    Public Sub Key(code As String, Optional dot As Integer = 60)
         For Each letter In code.Split(" "c)
-            Dim before As String = Decoded()
+            Dim before As String = [Get](Function() Form.RichTextBox1.Text.Trim())
             For Each c In letter
-                Dim held As Integer = If(c = "."c, 60, 180)
+                Dim held As Integer = If(c = "."c, dot, 180)
                 Cable.Send("S:60")
                 Threading.Thread.Sleep(held)
                 Cable.Send("M:" & held)
                 Threading.Thread.Sleep(60)
             Next
-            Assert.True(WaitFor(Function() Decoded() <> before, 5000), "nothing decoded for " & letter)
+            Assert.True(WaitFor(Function() [Get](Function() Form.RichTextBox1.Text.Trim()) <> before, 5000), "nothing decoded for " & letter)
         Next
     End Sub
 
-    ' RichTextBox1's letters without spaces, each red one in brackets.
+    ' RichTextBox1's letters without spaces, each red one in brackets, read from the runs of
+    ' colour that Mono's RichTextBox draws: its SelectionColor can report the run before.
     Public Function Decoded() As String
         Return [Get](Function()
-                         Dim r = Form.RichTextBox1, text As String = ""
-                         For i = 0 To r.TextLength - 1
-                             r.Select(i, 1)
-                             If r.SelectedText = " " Then Continue For
-                             text &= If(r.SelectionColor.ToArgb() = Color.Red.ToArgb(), "(" & r.SelectedText & ")", r.SelectedText)
-                         Next
-                         Return text
+                         Dim text As String = Form.RichTextBox1.Text, decodedText As String = ""
+                         Dim doc = Member(Form.RichTextBox1, "document")
+                         Dim tag = Member(doc.GetType().GetMethod("GetLine", flags).Invoke(doc, {1}), "tags")
+                         Do While tag IsNot Nothing
+                             Dim run As String = text.Substring(Member(tag, "Start") - 1, Member(tag, "Length")).Replace(" ", "")
+                             Dim red As Boolean = CType(Member(tag, "Color"), Color).ToArgb() = Color.Red.ToArgb()
+                             decodedText &= String.Concat(run.Select(Function(c) If(red, "(" & c & ")", c.ToString())))
+                             tag = Member(tag, "Next")
+                         Loop
+                         Return decodedText
                      End Function)
+    End Function
+
+    Private Const flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
+
+    Private Shared Function Member(o As Object, name As String) As Object
+        Dim t As Type = o.GetType()
+        Do Until t.GetField(name, flags) IsNot Nothing OrElse t.GetProperty(name, flags) IsNot Nothing
+            t = t.BaseType
+        Loop
+        Return If(t.GetField(name, flags)?.GetValue(o), t.GetProperty(name, flags)?.GetValue(o))
     End Function
 
     ' Runs the program's own Timer1 tick that many times, as that many 10 ms would.

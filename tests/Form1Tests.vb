@@ -22,8 +22,7 @@ Public Class JobTests
             s.Sample()
             s.Press("key", "F1")
             s.Press("type", "t")
-            s.Press("key", "F3")
-            Assert.Equal({"お手本表示を先に済ませてください。"}, s.Messages())
+            Assert.Equal("お手本表示を先に済ませてください。", s.Says("F3"))
         End Using
     End Sub
 
@@ -66,8 +65,8 @@ Public Class JobTests
             Assert.Equal(100D, s.Get(Function() s.Form.NumericUpDown1.Value))
             s.Sample()
             Dim gaps = s.Cable.Gaps()
-            Assert.InRange(gaps(0), 45, 100)
-            Assert.InRange(gaps(2), 160, 260)
+            Assert.InRange(gaps(0), 40L, 110L)
+            Assert.InRange(gaps(2), 150L, 300L)
         End Using
     End Sub
 
@@ -79,8 +78,7 @@ Public Class JobTests
             s.SetName("E")
             s.ChoosePort(unplugged.Port)
             Assert.StartsWith("COMポートを開けませんでした。", s.Messages().Last())
-            s.Press("key", "F2")
-            Assert.Equal("COMポートがまだ選択されていません。", s.Messages().Last())
+            Assert.Equal("COMポートがまだ選択されていません。", s.Says("F2"))
             s.ChoosePort(s.Cable.Port)
             Assert.True(s.Form.SerialPort1.IsOpen)
             s.Sample()

@@ -131,11 +131,33 @@ Public Class Session
 
     ' Presses keys on the window as a user does: "F2", or "type" and the text to type.
     Public Sub Press(ParamArray keys As String())
-        [Do](Sub() Form.Activate())
-        WaitFor(Function() [Get](Function() Form.ActiveForm Is Form), 3000)
-        Process.Start("xdotool", String.Join(" ", keys)).WaitForExit()
+        Dim window As String = Xdotool("search --name ""^" & [Get](Function() Form.Text) & "$""")
+        WaitFor(Function()
+                    If Xdotool("getactivewindow") = window AndAlso [Get](Function() Form.ActiveForm Is Form AndAlso Form.ContainsFocus) Then Return True
+                    Xdotool("windowactivate " & window)
+                    ' Mono can leave the keyboard focus nowhere after a MessageBox closes: put it back,
+                    ' as a click into the window does.
+                    [Do](Sub() CType(If(Form.ActiveControl, Form), Control).Focus())
+                    Return False
+                End Function, 3000)
+        Xdotool(String.Join(" ", keys))
         Threading.Thread.Sleep(200)
     End Sub
+
+    Private Shared Function Xdotool(args As String) As String
+        Dim p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        Dim output As String = p.StandardOutput.ReadToEnd().Trim()
+        p.WaitForExit()
+        Return output
+    End Function
+
+    ' Presses a key that should open a MessageBox, and returns its text once it is closed.
+    Public Function Says(key As String) As String
+        Dim before As Integer = Messages().Length
+        Press("key", key)
+        Assert.True(WaitFor(Function() Messages().Length > before, 5000), key & " showed no message")
+        Return Messages().Last()
+    End Function
 
     ' F2, then waits until the sample has been keyed to the end.
     Public Sub Sample()

@@ -13,15 +13,13 @@ Public Class SampleRules
     <Fact>
     Public Sub BadNamesAndRunsBeforeTheSampleAreRefusedAndNothingIsSent()
         Using s = Session.OnCable()
-            s.Press("key", "F3")
-            s.Press("key", "F4")
-            s.Press("key", "F2")
+            Assert.Equal("お手本表示を先に済ませてください。", s.Says("F3"))
+            Assert.Equal("お手本表示を先に済ませてください。", s.Says("F4"))
+            Assert.Equal("お名前を書き込んでください。", s.Says("F2"))
             s.SetName("@")
-            s.Press("key", "F2")
+            Assert.Equal("お名前先頭に不明な文字が含まれています。", s.Says("F2"))
             s.SetName("A@")
-            s.Press("key", "F2")
-            Assert.Equal({"お手本表示を先に済ませてください。", "お手本表示を先に済ませてください。", "お名前を書き込んでください。",
-                          "お名前先頭に不明な文字が含まれています。", "お名前に不明な文字が含まれています。"}, s.Messages())
+            Assert.Equal("お名前に不明な文字が含まれています。", s.Says("F2"))
             Assert.Equal("", s.Cable.Received())
         End Using
     End Sub

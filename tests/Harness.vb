@@ -58,13 +58,12 @@ End Class
 
 Public Class Session
     Implements IDisposable
-    Public ReadOnly Cable As Cable
+    Public ReadOnly Cable As New Cable()
     Public Form As Form1
     Private ReadOnly ui As Threading.Thread
     Private ReadOnly shown As New List(Of String)
 
-    Public Sub New(Optional cable As Cable = Nothing)
-        Me.Cable = If(cable, New Cable())
+    Public Sub New()
         Dim ready As New Threading.ManualResetEventSlim()
         ui = New Threading.Thread(
             Sub()

@@ -62,6 +62,8 @@ Public Class Session
     Public Form As Form1
     Private ReadOnly ui As Threading.Thread
     Private ReadOnly shown As New List(Of String)
+    ' Form1's X window, found by its title at the first key press.
+    Private window As String
 
     Public Sub New()
         Dim ready As New Threading.ManualResetEventSlim()
@@ -130,7 +132,7 @@ Public Class Session
 
     ' Presses keys on the window as a user does: "F2", or "type" and the text to type.
     Public Sub Press(ParamArray keys As String())
-        Dim window As String = Xdotool("search --name ""^" & [Get](Function() Form.Text) & "$""")
+        If window Is Nothing Then window = Xdotool("search --name ""^" & [Get](Function() Form.Text) & "$""")
         WaitFor(Function()
                     If Xdotool("getactivewindow") = window AndAlso [Get](Function() Form.ActiveForm Is Form AndAlso Form.ContainsFocus) Then Return True
                     Xdotool("windowactivate " & window)

@@ -1195,6 +1195,14 @@ Public Class Form1
                 ss3 += "お"
                 kana = True
             End If
+            If ss2 = "ッ" Then
+                ss3 += "ツ"
+                kana = True
+            End If
+            If ss2 = "っ" Then
+                ss3 += "つ"
+                kana = True
+            End If
 
             If ss2 = "ガ" Then
                 ss3 += "カ゛"

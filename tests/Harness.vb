@@ -91,8 +91,14 @@ Public Class Session
     ' A session on the cable whose name has been set and played as the sample.
     Public Shared Function Sampled(name As String) As Session
         Dim s = OnCable()
-        s.SetName(name)
-        s.Sample()
+        Try
+            s.SetName(name)
+            s.Sample()
+        Catch
+            ' Closed here, so that a failed sample leaves no window open for the next test.
+            s.Dispose()
+            Throw
+        End Try
         Return s
     End Function
 

@@ -1,12 +1,14 @@
 ' The rules and error paths that the jobs rest on.
 Public Class SampleRules
-    <Fact>
-    Public Sub SmallAndVoicedKanaArePlayedAsTheBaseKanaAndTheMark()
-        Using s = Session.Sampled("ガ")
-            Assert.Equal("カ゛", s.Get(Function() s.Form.TextBox1.Text))
-            Assert.Equal("カ゛", s.Get(Function() s.Form.Label6.Text & s.Form.Label7.Text))
-            ' カ is .-.. and ゛ is .., each letter closed by a "b".
-            Assert.Equal("abababab" & "abab", s.Cable.Received())
+    <Theory>
+    <InlineData("ガッ", "カ゛ツ")>
+    <InlineData("がっ", "か゛つ")>
+    Public Sub SmallAndVoicedKanaArePlayedAsTheBaseKanaAndTheMark(name As String, played As String)
+        Using s = Session.Sampled(name)
+            Assert.Equal(played, s.Get(Function() s.Form.TextBox1.Text))
+            Assert.Equal(played, s.Get(Function() s.Form.Label6.Text & s.Form.Label7.Text & s.Form.Label8.Text))
+            ' カ and か are .-.., ゛ is .., ツ and つ are .--., each letter closed by a "b".
+            Assert.Equal("abababab" & "abab" & "abababab", s.Cable.Received())
         End Using
     End Sub
 

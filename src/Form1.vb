@@ -568,7 +568,7 @@ Public Class Form1
         RXJ(41) = "ゐ"
         RXJ(42) = "ん"
         RXJ(43) = "て"
-        RXJ(44) = "ヱ"
+        RXJ(44) = "ゑ"
         RXJ(45) = "ー"
         RXJ(46) = "せ"
         RXJ(47) = "１"

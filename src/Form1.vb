@@ -98,6 +98,8 @@ Public Class Form1
                 ' it.
                 nn = y_High(y0)
                 g.DrawLine(p, x0, nn - 7, x0, nn + 7)
+                p.Dispose()
+                g.Dispose()
             Else
                 BlankCount += 10
                 ' After 2×SpaceAve of silence, the collected elements are decoded once as a

@@ -46,6 +46,7 @@ Public Class Form1
 
     Private receiveBuffer As New List(Of Byte)
     Private bufferLock As New Object
+    Private sigLock As New Object
     Private analyzeTimer As Threading.Timer
     Private partialLine As String = ""
 
@@ -228,13 +229,15 @@ Public Class Form1
 
     Public Sub ExtendedRead1()
         Dim NewSig As Integer
-        NewSig = ReceiveSig
-        If ReceiveSig > 0 Then
-            ExtendedOneWord(NewSig)
-            ' Resetting to 1, the empty root, makes the next letter build from scratch.
-            ReceiveSig = 1
-            SigCount = 0
-        End If
+        SyncLock sigLock
+            NewSig = ReceiveSig
+            If ReceiveSig > 0 Then
+                ExtendedOneWord(NewSig)
+                ' Resetting to 1, the empty root, makes the next letter build from scratch.
+                ReceiveSig = 1
+                SigCount = 0
+            End If
+        End SyncLock
     End Sub
     ''' <summary>
     ''' Runs on the serial port's event thread and only queues bytes; parsing waits for AnalyzeData.
@@ -324,26 +327,28 @@ Public Class Form1
     ''' (T), and dot then dash gives 2*2+1 = 5 (A). Rx, RXJ and RXK are indexed by this number.
     ''' </summary>
     Private Sub HandleSignalLength(n As Integer)
-        ReceiveSig *= 2
-        ' ReceiveSig passes 256 after eight elements and 20000 after fifteen. Clamping to 10000
-        ' keeps endless keying from overflowing, and any value above 256 still decodes as "*".
-        If ReceiveSig > 20000 Then
-            ReceiveSig = 10000
-        End If
-        ' SigAve is both the dot/dash threshold here and the unit length Button1_Click plays, so
-        ' the speed setting moves both.
-        If n > SigAve Then
-            ReceiveSig += 1
-        End If
-        BlankCount = 0
-        SigCount += 1
-        ' Holding SigCount at 30 or below keeps SigLen(SigCount) and Space(SigCount) inside their
-        ' bounds however long the keying runs.
-        If SigCount > 30 Then
-            SigCount = 20
-        End If
-        SigLen(SigCount) = n
-        gain1 = False
+        SyncLock sigLock
+            ReceiveSig *= 2
+            ' ReceiveSig passes 256 after eight elements and 20000 after fifteen. Clamping to 10000
+            ' keeps endless keying from overflowing, and any value above 256 still decodes as "*".
+            If ReceiveSig > 20000 Then
+                ReceiveSig = 10000
+            End If
+            ' SigAve is both the dot/dash threshold here and the unit length Button1_Click plays, so
+            ' the speed setting moves both.
+            If n > SigAve Then
+                ReceiveSig += 1
+            End If
+            BlankCount = 0
+            SigCount += 1
+            ' Holding SigCount at 30 or below keeps SigLen(SigCount) and Space(SigCount) inside their
+            ' bounds however long the keying runs.
+            If SigCount > 30 Then
+                SigCount = 20
+            End If
+            SigLen(SigCount) = n
+            gain1 = False
+        End SyncLock
     End Sub
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -26,7 +26,7 @@ Public Class Form1
     Dim scale_x, scale_y As Integer
     Dim stage As Integer
     Dim ReceiveSig As Integer
-    Dim gain1 As Boolean
+    Dim KeyDownFlag As Boolean
 
     Dim str2 As String = ""
     Dim ReadFlag As Boolean
@@ -89,7 +89,7 @@ Public Class Form1
                 End If
             End If
 
-            If gain1 Then
+            If KeyDownFlag Then
                 BlankCount = 0
                 SpaceFlag = False
                 ReadFlag = False
@@ -104,10 +104,10 @@ Public Class Form1
             Else
                 BlankCount += 10
                 ' After 2×SpaceAve of silence, the collected elements are decoded once as a
-                ' letter. ReadFlag blocks a repeat until gain1 clears it. At the default 120 that
+                ' letter. ReadFlag blocks a repeat until KeyDownFlag clears it. At the default 120 that
                 ' means passing 240, i.e. 24 ticks.
                 If BlankCount > SpaceAve * 2 And ReadFlag = False Then
-                    ExtendedRead1()
+                    ReadLetter()
                     SigCount = 0
                     ReadFlag = True
                 End If
@@ -191,7 +191,7 @@ Public Class Form1
     ''' NextCount then advances. Any other letter is red and restarts the match from the first
     ''' letter.
     ''' </summary>
-    Private Function ExtendedOneWord(NewSig) As Integer
+    Private Function DecodeLetter(NewSig) As Integer
         Dim i As Integer
         Dim str As String
         If (NewSig > 1) And (NewSig < 257) Then
@@ -216,23 +216,23 @@ Public Class Form1
             End If
             RichTextBox1.AppendText(str)
             BlankCount = 0
-            ExtendedOneWord = 0
+            DecodeLetter = 0
         Else
             RichTextBox1.SelectionColor = Color.Red
             NextCount = 1
             RichTextBox1.AppendText("*")
             BlankCount = 0
-            ExtendedOneWord = 1
+            DecodeLetter = 1
         End If
 
     End Function
 
-    Public Sub ExtendedRead1()
+    Public Sub ReadLetter()
         Dim NewSig As Integer
         SyncLock sigLock
             NewSig = ReceiveSig
             If ReceiveSig > 0 Then
-                ExtendedOneWord(NewSig)
+                DecodeLetter(NewSig)
                 ' Resetting to 1, the empty root, makes the next letter build from scratch.
                 ReceiveSig = 1
                 SigCount = 0
@@ -312,14 +312,14 @@ Public Class Form1
     Private Sub HandleSpaceLength(n As Integer)
         If startflag = False Then
             startflag = True
-            gain1 = True
+            KeyDownFlag = True
             ReceiveSig = 1
             Exit Sub
         End If
         Space(SigCount) = n
-        ' gain1 is set by S: lines and cleared by M: lines. While it is set, Timer1_Tick draws a
+        ' KeyDownFlag is set by S: lines and cleared by M: lines. While it is set, Timer1_Tick draws a
         ' yellow tick and holds BlankCount at zero.
-        gain1 = True
+        KeyDownFlag = True
     End Sub
     ''' <summary>
     ''' ReceiveSig builds the letter index as a binary number with a leading 1. Each M: line doubles
@@ -347,7 +347,7 @@ Public Class Form1
                 SigCount = 20
             End If
             SigLen(SigCount) = n
-            gain1 = False
+            KeyDownFlag = False
         End SyncLock
     End Sub
 

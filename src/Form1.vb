@@ -1112,7 +1112,7 @@ Public Class Form1
         Dim ss, ss2, ss3 As String
         ' This x0 is a local that shadows the field, so drawing the sample does not move the live
         ' trace.
-        Dim i, n, EngJpnCount, test, TxIndex, Numb, SigAveZ, SpaceAveZ, x0 As Integer
+        Dim i, n, EngJpnCount, unitWidth, TxIndex, Numb, dotMs, dashMs, x0 As Integer
         Dim g, g1 As Graphics
         Dim p As Pen
         Dim str, s As String
@@ -1456,7 +1456,7 @@ Public Class Form1
         g1.FillRectangle(Brushes.Black, 0, 0, scale_x, scale_y) ' Black
 
         n = ss.Length
-        test = 0
+        unitWidth = 0
         For i = 1 To n
             ss2 = Mid(ss, i, 1)
             If EngJpn = 0 Then
@@ -1465,13 +1465,13 @@ Public Class Form1
                     MessageBox.Show("お名前に不明な文字が含まれています。")
                     Exit Sub
                 End If
-                test += Txl(TxIndex)
+                unitWidth += Txl(TxIndex)
             ElseIf EngJpn = 1 Then
                 EngJpnCount = 0
                 Numb = 0
                 Do
                     If ss2 = tJ(Numb) Then
-                        test += txj(Numb)
+                        unitWidth += txj(Numb)
                         EngJpnCount += 1
                         Exit Do
                     End If
@@ -1487,7 +1487,7 @@ Public Class Form1
                 Numb = 0
                 Do
                     If ss2 = tK(Numb) Then
-                        test += txj(Numb)
+                        unitWidth += txj(Numb)
                         EngJpnCount += 1
                         Exit Do
                     End If
@@ -1500,19 +1500,19 @@ Public Class Form1
 
             End If
         Next
-        ' test first holds the summed widths, then becomes pixels per unit. It is 30 px when
+        ' unitWidth first holds the summed widths, then becomes pixels per unit. It is 30 px when
         ' everything fits in scale_x - 50; otherwise that width is shared out. Example: ABC sums
         ' 12+16+18 = 46. 46*30 = 1380 exceeds 1334-50 = 1284, so the unit is 1284/46 = 27.9,
         ' stored as 28.
-        If test * 30 < scale_x - 50 Then
-            test = 30
+        If unitWidth * 30 < scale_x - 50 Then
+            unitWidth = 30
         Else
-            test = (scale_x - 50) / test
+            unitWidth = (scale_x - 50) / unitWidth
         End If
         ' One unit is SigAve ms, a dash is 3 units, and 6 units of OFF follow each letter. At 120
         ' ms: dot 120, dash 360, letter gap 720.
-        SigAveZ = SigAve
-        SpaceAveZ = SigAveZ * 3
+        dotMs = SigAve
+        dashMs = dotMs * 3
 
         ' Drawing starts 20 px in. Each letter adds its pattern units plus 5 units of gap to x0.
         x0 = 20
@@ -1659,33 +1659,33 @@ Public Class Form1
             For n = 1 To str.Length
                 ss3 = Mid(str, n, 1)
                 If ss3 = "1" Then
-                    g1.FillRectangle(Brushes.Yellow, x0, 22, test, 23)
+                    g1.FillRectangle(Brushes.Yellow, x0, 22, unitWidth, 23)
 
-                    x0 += test
+                    x0 += unitWidth
                     SerialPort1.WriteLine("a")
-                    System.Threading.Thread.Sleep(SigAveZ)
+                    System.Threading.Thread.Sleep(dotMs)
                 End If
                 If ss3 = "2" Then
                     SerialPort1.WriteLine("b")
-                    System.Threading.Thread.Sleep(SigAveZ)
-                    x0 += test
+                    System.Threading.Thread.Sleep(dotMs)
+                    x0 += unitWidth
                 End If
                 If ss3 = "3" Then
-                    g1.FillRectangle(Brushes.Yellow, x0, 22, test * 3, 23)
+                    g1.FillRectangle(Brushes.Yellow, x0, 22, unitWidth * 3, 23)
 
-                    x0 += test * 3
+                    x0 += unitWidth * 3
                     SerialPort1.WriteLine("a")
-                    System.Threading.Thread.Sleep(SpaceAveZ)
+                    System.Threading.Thread.Sleep(dashMs)
                 End If
                 If ss3 = "4" Then
                     SerialPort1.WriteLine("b")
-                    System.Threading.Thread.Sleep(SpaceAveZ * 2)
-                    x0 += test * 7
+                    System.Threading.Thread.Sleep(dashMs * 2)
+                    x0 += unitWidth * 7
                 End If
             Next
             SerialPort1.WriteLine("b") 'OFF
-            x0 += test * 5
-            System.Threading.Thread.Sleep(SpaceAveZ * 2)
+            x0 += unitWidth * 5
+            System.Threading.Thread.Sleep(dashMs * 2)
         Next
         otehonpass = True
 

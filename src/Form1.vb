@@ -57,7 +57,6 @@ Public Class Form1
     ''' </summary>
     Public Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         Dim i As Integer
-        Dim ss As String
         Dim nn As Integer
         If startflag Then
             x0 += 2
@@ -170,9 +169,7 @@ Public Class Form1
     ''' </summary>
     Private Sub omedetou()
         Dim form2 As New Form2()
-        Dim name As String
-        name = TextBox1.Text
-        form2.Label1.Text = name & "さん　よくできました。！"
+        form2.Label1.Text = TextBox1.Text & "さん　よくできました。！"
 
         form2.StartPosition = FormStartPosition.CenterScreen
         form2.Show()
@@ -985,8 +982,7 @@ Public Class Form1
         Dim s As String
         Dim ss As String
         ss = TextBox1.Text
-        Dim tm As Integer = ss.Length
-        If tm > 10 Then
+        If ss.Length > 10 Then
             MessageBox.Show("お名前は10文字以内です。")
             TextBox1.Text = ss.Substring(0, 10)
         End If
@@ -1113,8 +1109,7 @@ Public Class Form1
         ' This x0 is a local that shadows the field, so drawing the sample does not move the live
         ' trace.
         Dim i, n, EngJpnCount, unitWidth, TxIndex, Numb, dotMs, dashMs, x0 As Integer
-        Dim g, g1 As Graphics
-        Dim p As Pen
+        Dim g1 As Graphics
         Dim str, s As String
         PaintFlag = True
 
@@ -1710,7 +1705,7 @@ Public Class Form1
         End If
 
         Dim ss As String = TextBox1.Text
-        Dim i, j, test As Integer
+        Dim i As Integer
         Dim g As Graphics
         Dim p As Pen
 
@@ -1798,7 +1793,7 @@ Public Class Form1
     ''' sequence therefore do not block success.
     ''' </summary>
     Private Sub RichTextBox1_TextChanged(sender As Object, e As EventArgs) Handles RichTextBox1.TextChanged
-        Dim i, j, k As Integer
+        Dim i, k As Integer
         Dim str, ss, s0, s1 As String
         If KaishiFlag Then
             s0 = TextBox1.Text : k = s0.Length : ss = ""
@@ -1851,7 +1846,7 @@ Public Class Form1
         End If
 
         Dim ss As String = TextBox1.Text
-        Dim i, j, test As Integer
+        Dim i As Integer
         Dim g As Graphics
         Dim p As Pen
 

@@ -916,7 +916,7 @@ Public Class Form1
         NumericUpDown1.Value = 50
 
         SigAve = 120
-        SpaceAve = 120
+        SpaceAve = SigAve
 
         ReceiveSig = 1
         scale_x = PictureBox1.Width
@@ -1082,7 +1082,7 @@ Public Class Form1
     ''' PaintFlag turns True on the first Button1, Button2 or Button3 click. After that, repaints no
     ''' longer clear the pictures.
     ''' </summary>
-    Private Sub Form1_Paint(sender As Object, e As PaintEventArgs) Handles MyClass.Paint
+    Private Sub Form1_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
         Dim y As Integer
         If PaintFlag = False Then
             Dim g As Graphics = PictureBox1.CreateGraphics

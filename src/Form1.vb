@@ -229,12 +229,14 @@ Public Class Form1
         SyncLock sigLock
             NewSig = ReceiveSig
             If ReceiveSig > 0 Then
-                DecodeLetter(NewSig)
                 ' Resetting to 1, the empty root, makes the next letter build from scratch.
                 ReceiveSig = 1
                 SigCount = 0
             End If
         End SyncLock
+        ' Decoded outside the lock: DecodeLetter touches neither field, and its text change can
+        ' open Form2, which HandleSignalLength need not wait for.
+        If NewSig > 0 Then DecodeLetter(NewSig)
     End Sub
     ''' <summary>
     ''' Runs on the serial port's event thread and only queues bytes; parsing waits for AnalyzeData.
